@@ -4,11 +4,11 @@
 # - the download site: nginx serves SITE (which holds archives/FILE) for any host name, reached
 #   through http_proxy; a file SITE lacks answers 404. It stops when the program ends.
 # - the Windows folder: windir is stubs/windows, which holds Microsoft.NET/Framework/v4.0.30319/vbc.exe.
-# Usage: bash stubs/start.sh SITE     (SITE_PORT sets the site's port, 18080 by default)
+# Usage: bash stubs/start.sh SITE
 set -eu
 here=$(cd "$(dirname "$0")" && pwd)
 site=$(cd "$1" && pwd)
-port=${SITE_PORT:-18080}
+port=18080
 prefix=$(mktemp -d)
 cat > "$prefix/nginx.conf" <<CONF
 master_process off; daemon off; pid nginx.pid; error_log stderr;

@@ -57,9 +57,6 @@ Public Class VersionUpTests
     Public Sub VersionUpRefusesWhileAmtsProRuns()
         Dim amtsPro As String = Path.Combine(work, "AmtsPro")
         File.Copy("/bin/sleep", amtsPro)
-        Using running As Process = Process.Start(New ProcessStartInfo("chmod", "+x " & amtsPro) With {.UseShellExecute = False})
-            running.WaitForExit()
-        End Using
         Using running As Process = Process.Start(New ProcessStartInfo(amtsPro, "60") With {.UseShellExecute = False})
             StartAndAnswer("AMTS-Proバージョンアップメッセージ")
             running.Kill()

@@ -1,4 +1,5 @@
 ' Acts as the user on the display with xdotool: finds a window by its whole title and keys into it.
+' The tests share the display and the AMTS folder: one at a time.
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 Friend Module Xdo
