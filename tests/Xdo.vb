@@ -1,7 +1,7 @@
-' Acts as the user on the display with xdotool: finds a window by its whole title and keys into it.
 ' The tests share the display and the AMTS folder: one at a time.
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
+' Acts as the user on the display with xdotool: finds a window by its whole title and keys into it.
 Friend Module Xdo
     Friend Function Run(ByVal args As String) As String
         Dim info As New ProcessStartInfo("xdotool", args) With {
