@@ -75,8 +75,8 @@ Public Class Form1
             End
         End If
         DownLoadFiles()
-        If File.Exists(System.Environment.GetFolderPath(System.Environment.SpecialFolder.ProgramFiles) + "\JALTETOR Corp\AMTS ST\AmtsPro.exe.config") Then
-            File.Delete(System.Environment.GetFolderPath(System.Environment.SpecialFolder.ProgramFiles) + "\JALTETOR Corp\AMTS ST\AmtsPro.exe.config")
+        If File.Exists(Me.txtAmazonFile.Text + ".config") Then
+            File.Delete(Me.txtAmazonFile.Text + ".config")
         End If
         Call SetShortCut()
         myMessage = "AMTS-PROのバージョンアップが完了しました。"
@@ -130,11 +130,12 @@ Public Class Form1
         Try
             st = wc2.OpenRead(URL)
             st.Close()
+            wc2.DownloadFile(URL, pathName + ".new") '新しいファイルを受け取ってから旧ファイルと置き換える
             If File.Exists(pathName) Then
                 File.Delete(pathName)
             End If
-            wc2.DownloadFile(URL, pathName)
-        Catch ex As WebException
+            File.Move(pathName + ".new", pathName)
+        Catch ex As WebException When IsNothing(st) 'サイトにないファイルは更新しない
         Finally
             If Not (IsNothing(st)) Then
                 st.Close()
@@ -298,7 +299,7 @@ Public Class Form1
             dlg.InitialDirectory = System.Environment.GetFolderPath(System.Environment.SpecialFolder.Desktop)
             dlg.CheckFileExists = True
             dlg.CheckPathExists = True
-            dlg.Filter = "AmtsPro.exe|*"
+            dlg.Filter = "AmtsPro.exe|AmtsPro.exe"
 
             If dlg.ShowDialog() = DialogResult.OK Then
                 Me.txtAmazonFile.Text = dlg.FileName

@@ -1,5 +1,5 @@
 ' Runs the built program through the README's start command (stubs/start.sh) as its own process, since
-' every way through VersionUp ends the program.
+' every way through VersionUp ends the program; DownLoad, which doesn't end it, runs in the test process.
 Public Class VersionUpTests
     Implements IDisposable
 
@@ -60,6 +60,27 @@ Public Class VersionUpTests
         Using running As Process = Process.Start(New ProcessStartInfo(amtsPro, "60") With {.UseShellExecute = False})
             StartAndAnswer("AMTS-Proバージョンアップメッセージ")
             running.Kill()
+        End Using
+        Assert.Equal("old exe", File.ReadAllText(amtsFolder & "\AmtsPro.exe"))
+    End Sub
+
+    <Fact>
+    Public Sub DownLoadKeepsTheOldCopyAndFailsWhenTheFetchFails()
+        Dim download As MethodInfo = GetType(Form1).GetMethod("DownLoad", BindingFlags.NonPublic Or BindingFlags.Instance)
+        Using site As New Net.HttpListener, form As New Form1
+            site.Prefixes.Add("http://127.0.0.1:18081/")
+            site.Start()
+            ' The site has the file when it is looked for, then answers the fetch with a server error.
+            Dim answers As Task = Task.Run(Sub()
+                                               site.GetContext().Response.Close(Text.Encoding.ASCII.GetBytes("new exe"), False)
+                                               Dim fetch As Net.HttpListenerContext = site.GetContext()
+                                               fetch.Response.StatusCode = 500
+                                               fetch.Response.Close()
+                                           End Sub)
+            form.Controls("txtAmazonFile").Text = amtsFolder & "\AmtsPro.exe"
+            Dim thrown As Exception = Assert.Throws(Of TargetInvocationException)(Function() download.Invoke(form, {"http://127.0.0.1:18081/archives/AmtsPro.exe"}))
+            Assert.IsType(Of Net.WebException)(thrown.InnerException)
+            answers.Wait()
         End Using
         Assert.Equal("old exe", File.ReadAllText(amtsFolder & "\AmtsPro.exe"))
     End Sub
