@@ -178,7 +178,6 @@ Public Class Form1
         Dim frameWorkDir As String = Environment.GetEnvironmentVariable("windir") + "\Microsoft.NET\Framework"
         Dim frameworkArray As New ArrayList
         Dim versionSort As String
-        Dim verSort As Double
         Dim dirPath As String
         Dim verString As String
         If Not Directory.Exists(frameWorkDir) Then
@@ -200,8 +199,7 @@ Public Class Form1
         'ソート後一番最後の要素が最新版
         versionSort = versionArray(versionArray.Length - 1)
         If IsNumeric(versionSort.Split(".")(0) + "." + versionSort.Split(".")(1)) Then
-            verSort = CDbl(versionSort.Split(".")(0) + "." + versionSort.Split(".")(1))
-            Return verSort
+            Return CDbl(versionSort.Split(".")(0) + "." + versionSort.Split(".")(1))
         Else
             Return 0
         End If
