@@ -123,14 +123,14 @@ Public Class Form1
         'ファイルの更新
         '--------------------------------
         Dim strPath As String = Mid(Me.txtAmazonFile.Text, 1, Me.txtAmazonFile.Text.Length - "AmtsPro.exe".Length - 1)
-        Dim wc2 As New WebClient
+        Dim wc As New WebClient
         Dim fName As String = Path.GetFileName(URL)
         Dim pathName As String = strPath + "\" + fName
         Dim st As Stream
         Try
-            st = wc2.OpenRead(URL)
+            st = wc.OpenRead(URL)
             st.Close()
-            wc2.DownloadFile(URL, pathName + ".new") '新しいファイルを受け取ってから旧ファイルと置き換える
+            wc.DownloadFile(URL, pathName + ".new") '新しいファイルを受け取ってから旧ファイルと置き換える
             If File.Exists(pathName) Then
                 File.Delete(pathName)
             End If
